@@ -137,8 +137,6 @@ Partial Public Class Form1
                 tu0(n1) = 0
                 tf(n1) = 0
                 ifix(n1) = 0
-                xx(n1) = 0
-                yy(n1) = 0
                 tf0(n1) = 0
             Next
 
@@ -222,6 +220,7 @@ Partial Public Class Form1
             ' resize keeps the old scale and offsets.
             CalcAutoScale()          ' 頂点座標から自動スケール計算
             DrawMode = "ElementDraw"
+            PictureBox1.Invalidate()
         End If
     End Sub
 
@@ -367,7 +366,7 @@ Partial Public Class Form1
         Dim k0 As Single
 
         ' ---------------- 境界条件(FIXD)を満たす下記の操作が行われる
-        ' -- Replace tk(m1,1) by a 'BIG NO.' & tf(m1)=0 for every fixed value
+        ' -- Replace tk(m1,1) by a 'BIG NO.' & tf(m1)=u(m1) for every fixed value
         ' -- if u(m1)=0 , just replace tk(m1,1)&tf(m1)=0
         ' -- if u(m1)<>0 , and a bar element
 
@@ -387,9 +386,9 @@ Partial Public Class Form1
                     j = i + i1 ' j = p1 + p2
                     If j <= n3 Then tf(j) = tf(j) - tk(i, i1 + 1) * u0 : tk(i, i1 + 1) = 0
                 Next
-                ' The diagonal becomes 1 and the right-hand side 0, so this row no longer couples
-                ' to any other DOF.
-                tk(i, 1) = 1 : tf(i) = 0
+                ' The diagonal becomes 1 and the right-hand side u0, so this row no longer couples
+                ' to any other DOF and the solve returns u0.
+                tk(i, 1) = 1 : tf(i) = u0
             End If
 
             ' For rotation, tu0 holds a joint ratio. A value of 0 leaves the rotation free, 1
@@ -664,18 +663,18 @@ Partial Public Class Form1
                 Next
                 Print(1, SPC(2), kp, ii(kp), Format(fkk(1), "0.0000e+00"), Format(fkk(2), "0.0000e+00"), Format(fkk(3), "0.0000e+00"), vbCrLf)
                 Print(1, SPC(12), jj(kp), Format(fkk(4), "0.0000e+00"), Format(fkk(5), "0.0000e+00"), Format(fkk(6), "0.0000e+00"), vbCrLf, vbCrLf)
-                ' maxelno receives the start node of the element, which matches the 節点 label in
+                ' maxelno receives the node where the moment acts, which matches the 節点 label in
                 ' the status text. Ties go to the later element because the test uses >=.
                 If System.Math.Abs(fkk(3)) >= System.Math.Abs(maxmoment) Then maxmoment = fkk(3) : maxelno = ip2
-                If System.Math.Abs(fkk(6)) >= System.Math.Abs(maxmoment) Then maxmoment = fkk(6) : maxelno = ip2
+                If System.Math.Abs(fkk(6)) >= System.Math.Abs(maxmoment) Then maxmoment = fkk(6) : maxelno = i3
                 moment(kp, 1) = fkk(3) : moment(kp, 2) = fkk(6)
                 axialforce(kp, 1) = fkk(1) : axialforce(kp, 2) = fkk(4)  ' Fx1:軸力（始点）、Fx4:軸力（終点）
                 shearforce(kp, 1) = fkk(2) : shearforce(kp, 2) = fkk(5)  ' せん断力追加
                 If System.Math.Abs(fkk(2)) >= System.Math.Abs(maxshearforce) Then
-                    maxshearforce = fkk(2) : maxsfelno = ip2  ' せん断力
+                    maxshearforce = fkk(2) : maxsfelno = kp  ' せん断力
                 End If
                 If System.Math.Abs(fkk(5)) >= System.Math.Abs(maxshearforce) Then
-                    maxshearforce = fkk(5) : maxsfelno = ip2  ' せん断力
+                    maxshearforce = fkk(5) : maxsfelno = kp  ' せん断力
                 End If
             Next
 
