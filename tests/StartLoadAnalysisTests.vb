@@ -1,5 +1,5 @@
-Public Class AnalysisTests
-    Friend Shared ReadOnly Cant As String() = {"2,1,1,1,1", "1,0.0,0.0", "2,2.0,0.0", "1,1,2,1", "1,2.0E+08,0.01,1.0E-04", "1,1,0.0,1,0.0,1,1.0", "2,0.0,-10.0,0.0", """Cantilever"""}
+Public Class StartLoadAnalysisTests
+    Private Shared ReadOnly Cant As String() = {"2,1,1,1,1", "1,0.0,0.0", "2,2.0,0.0", "1,1,2,1", "1,2.0E+08,0.01,1.0E-04", "1,1,0.0,1,0.0,1,1.0", "2,0.0,-10.0,0.0", """Cantilever"""}
 
     Private Shared Sub Near(expected As Double, actual As Double)
         Assert.InRange(actual, expected - Math.Abs(expected) * 0.0005, expected + Math.Abs(expected) * 0.0005)
@@ -91,7 +91,7 @@ Public Class AnalysisTests
     End Sub
 
     <Fact>
-    Public Sub AnalysisSolvesModelOfMoreNodesThanDofsFitInMxnp()
+    Public Sub AnalysisSolvesModelOf2000Nodes()
         Dim lines As New List(Of String) From {"2000,1000,1,1000,1000"}
         For k = 1 To 1000
             lines.Add($"{2 * k - 1},0.0,{3 * k}.0") : lines.Add($"{2 * k},2.0,{3 * k}.0")
