@@ -118,6 +118,8 @@ Partial Public Class Form1
 
             Dim istr As String = fname
             ' File number 1 is shared with output1, and each closes it before the other opens it.
+            ' A load that failed part-way left it open, so it is closed here first.
+            FileClose(1)
             FileOpen(1, istr, OpenMode.Input)
 
             '  ------ データ入力 --------
@@ -173,6 +175,8 @@ Partial Public Class Form1
                     MessageBox.Show("要素データエラー  要素No= " & ielm) : Stop
                 End If
             Next
+            ' Clears the previous model's materials, so that a number with no record here stays zero.
+            Array.Clear(ee, 0, ee.Length) : Array.Clear(aa, 0, aa.Length) : Array.Clear(ai, 0, ai.Length)
             For n1 = 1 To nm
                 ' Materials are stored by their own number, not by read order.
                 Input(1, matno) : Input(1, ee(matno)) : Input(1, aa(matno)) : Input(1, ai(matno))
@@ -254,7 +258,7 @@ Partial Public Class Form1
     End Sub
 
     ' ---------------------------------- 要素毎拘束・荷重情報入力 ------------------------------
-    Public Sub fmtk()
+    Public Function fmtk() As Boolean
         'General Stiffness Matrix K and General vector of disp u and load f
         Dim nn As Integer, ii1 As Integer, i2 As Integer, i As Integer, i3 As Integer, j As Integer, ip As Integer
         Dim xi As Single, yi As Single, xj As Single, yj As Single
@@ -287,11 +291,11 @@ Partial Public Class Form1
             aaaa = aa(ip)  ' 断面積
             ai2 = ai(ip)  ' 断面2次モーメント
 
-            ' Returns before the remaining elements are assembled. A material number that has no
-            ' record read for it still has zero properties.
+            ' Returns False before the remaining elements are assembled, and the analysis stops. A
+            ' material number that has no record read for it still has zero properties.
             If eeee = 0 Or aaaa = 0 Or ai2 = 0 Then
                 MessageBox.Show("材料特性が定義されていません。入力して下さい。")
-                Exit Sub
+                Return False
             End If
 
 
@@ -349,7 +353,8 @@ Partial Public Class Form1
                 Next
             Next
         Next
-    End Sub
+        Return True
+    End Function
 
 
     ' ************************************************************************************************
@@ -769,6 +774,7 @@ Partial Public Class Form1
                                     & "ux=" & dx.ToString("#.###e+00") & ", uy=" & dy.ToString("#.###e+00") & ", θ=" & th.ToString("#.###e+00")
 
             g.DrawString(labelText, labelFont, labelBrush, x + 5, y - 40)
+            labelFont.Dispose() : labelBrush.Dispose()
 
         ElseIf hoverElement > 0 Then
             ' 要素中点に値表示（モーメント・せん断力・軸力）
@@ -792,6 +798,7 @@ Partial Public Class Form1
                                       "N1=" & n1.ToString("#.###e+00") & ", N2=" & n2.ToString("#.###e+00")
 
             g.DrawString(forceText, forceFont, forceBrush, mid_x + 5, mid_y - 40)
+            forceFont.Dispose() : forceBrush.Dispose()
 
         End If
     End Sub
@@ -1590,11 +1597,12 @@ Partial Public Class Form1
 
 
     Private Sub ＦＥＭ解析FToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ＦＥＭ解析FToolStripMenuItem.Click
-        ' The order matters. band sets ibh, which fmtk uses to clear and assemble. bound edits the
+        ' The order matters. band sets ibh, which fmtk uses to clear and assemble; fmtk returns
+        ' False for an undefined material, and the analysis stops there. bound edits the
         ' assembled band. bandmatrix solves for tu. output1 reads tu and fills the force arrays
         ' that the diagrams draw.
         band() '**********   BAND   *************************
-        fmtk() '**********   FMTK   *************************
+        If Not fmtk() Then Exit Sub '**********   FMTK   *************
         bound() '*********   BOUND   ************************
         bandmatrix() '***** BANDMATRIX   ********************
         '
