@@ -42,7 +42,7 @@ Partial Public Class Form1
         Dim mm(mxne) As Integer ' element type
         Dim nm As Integer   ' number of element type
         Dim maxmoment As Single ' max moment
-        Dim maxelno As Integer           ' max moment element no
+        Dim maxmomentnode As Integer           ' max moment node no
         Dim maxshearforce As Single ' max shear force
         Dim maxsfelno As Integer
         Dim moment(mxne, 2) As Single ' element moment
@@ -668,10 +668,9 @@ Partial Public Class Form1
                 Next
                 Print(1, SPC(2), kp, ii(kp), Format(fkk(1), "0.0000e+00"), Format(fkk(2), "0.0000e+00"), Format(fkk(3), "0.0000e+00"), vbCrLf)
                 Print(1, SPC(12), jj(kp), Format(fkk(4), "0.0000e+00"), Format(fkk(5), "0.0000e+00"), Format(fkk(6), "0.0000e+00"), vbCrLf, vbCrLf)
-                ' maxelno receives the node where the moment acts, which matches the 節点 label in
-                ' the status text. Ties go to the later element because the test uses >=.
-                If System.Math.Abs(fkk(3)) >= System.Math.Abs(maxmoment) Then maxmoment = fkk(3) : maxelno = ip2
-                If System.Math.Abs(fkk(6)) >= System.Math.Abs(maxmoment) Then maxmoment = fkk(6) : maxelno = i3
+                ' Ties go to the later element because the test uses >=.
+                If System.Math.Abs(fkk(3)) >= System.Math.Abs(maxmoment) Then maxmoment = fkk(3) : maxmomentnode = ip2
+                If System.Math.Abs(fkk(6)) >= System.Math.Abs(maxmoment) Then maxmoment = fkk(6) : maxmomentnode = i3
                 moment(kp, 1) = fkk(3) : moment(kp, 2) = fkk(6)
                 axialforce(kp, 1) = fkk(1) : axialforce(kp, 2) = fkk(4)  ' Fx1:軸力（始点）、Fx4:軸力（終点）
                 shearforce(kp, 1) = fkk(2) : shearforce(kp, 2) = fkk(5)  ' せん断力追加
@@ -717,16 +716,16 @@ Partial Public Class Form1
             Dim exists As Boolean
             exists = My.Computer.FileSystem.FileExists("c:\Program files\hidemaru\hidemaru.exe")
             Dim a As String
-            Dim asadC As String, p1 As String, p2 As String
+            Dim wordpad As String, p1 As String, p2 As String
             a = Environ("windir") : p1 = InStr(a, "\") : p2 = Mid(a, 1, p1 - 1)
 
             If Environ("OS") = "Windows_NT" Then
-                asadC = (p2 & "\Program files\Windows NT\accessories\wordpad ")
+                wordpad = (p2 & "\Program files\Windows NT\accessories\wordpad ")
             Else
-                asadC = (p2 & "\program files\accessories\wordpad ")
+                wordpad = (p2 & "\program files\accessories\wordpad ")
             End If
 
-            ToolStripStatusLabel1.Text = "最大モーメント= " & Format(maxmoment, "#.####e+00") & " (節点 " & maxelno & " ) ,最大せん断力= " & Format(maxshearforce, "#.####e+00") & "(要素 " & maxsfelno & "), 最大軸力 = " & Format(maxaxf, "#.####e+00") & " (要素 " & axfc & ") ,最大変位 = " & Format(maxvalue, "#.####e+00") & " (節点 " & ipmax & " ) "
+            ToolStripStatusLabel1.Text = "最大モーメント= " & Format(maxmoment, "#.####e+00") & " (節点 " & maxmomentnode & " ) ,最大せん断力= " & Format(maxshearforce, "#.####e+00") & "(要素 " & maxsfelno & "), 最大軸力 = " & Format(maxaxf, "#.####e+00") & " (要素 " & axfc & ") ,最大変位 = " & Format(maxvalue, "#.####e+00") & " (節点 " & ipmax & " ) "
 
         End Sub
 
@@ -997,10 +996,10 @@ Partial Public Class Form1
         ' maximum load of 50 gives 1.512 px per unit. Nodal moments are not drawn.
         scl = PictureBox1.Height * 0.1 / maxLoad  ' 荷重を配置する領域に合わせたスケールファクター
 
-        Dim arrowColor As Pen = New Pen(Color.Red, 2)  ' 赤色で少し太いペン
+        Dim arrowPen As Pen = New Pen(Color.Red, 2)  ' 赤色で少し太いペン
         Dim adjustCap As New AdjustableArrowCap(6, 6)  ' 矢印の頭の大きさを調整
         adjustCap.MiddleInset = 3  ' 矢印の頭のサイズを調整
-        arrowColor.CustomEndCap = adjustCap  ' 矢印の頭を設定
+        arrowPen.CustomEndCap = adjustCap  ' 矢印の頭を設定
 
         ' 節点における荷重条件を表示
         For nodeId As Integer = 1 To np
@@ -1015,7 +1014,7 @@ Partial Public Class Form1
                 ' The arrow ends at the node, and its tail lies opposite the load direction.
                 Dim dy As Single = CSng(-fy * scl) ' Y方向はGYで反転済みなので反転する
 
-                g.DrawLine(arrowColor, px - dx, py - dy, px, py)  ' 矢印の描画
+                g.DrawLine(arrowPen, px - dx, py - dy, px, py)  ' 矢印の描画
             End If
         Next
     End Sub
@@ -1033,8 +1032,6 @@ Partial Public Class Form1
 
             If M1 > maxMom Then
                 maxMom = M1
-                ' maxElemNodeId holds a node number here, but an element number in the shear
-                ' diagram.
                 maxElemNodeId = ii(elementNo) ' Start node of element
             End If
             If M2 > maxMom Then
@@ -1107,8 +1104,8 @@ Partial Public Class Form1
 
     ' *******************************************
     Private Sub DrawDeformedShape(g As Graphics)
-        Dim bluePen As New Pen(Color.Red, 2) ' 赤色にして少しボールドな線
-        bluePen.DashStyle = DashStyle.Dash ' 点線設定
+        Dim redPen As New Pen(Color.Red, 2) ' 赤色にして少しボールドな線
+        redPen.DashStyle = DashStyle.Dash ' 点線設定
 
         Dim maxDisp = 0.0, nodeIdMax As Integer = 1
         For i As Integer = 1 To np
@@ -1131,13 +1128,13 @@ Partial Public Class Form1
         Dim alpha As Double = maxOffset / (scl * maxDisp)
 
         For iElem As Integer = 1 To ne
-            Dim ninsi = New Integer() {ii(iElem), jj(iElem)}
+            Dim endNodes = New Integer() {ii(iElem), jj(iElem)}
             Dim ptxy = New (Double, Double)() {
-                (xx(ninsi(0)) + tu(3 * ninsi(0) - 2) * alpha, yy(ninsi(0)) + tu(3 * ninsi(0) - 1) * alpha),
-                (xx(ninsi(1)) + tu(3 * ninsi(1) - 2) * alpha, yy(ninsi(1)) + tu(3 * ninsi(1) - 1) * alpha)
+                (xx(endNodes(0)) + tu(3 * endNodes(0) - 2) * alpha, yy(endNodes(0)) + tu(3 * endNodes(0) - 1) * alpha),
+                (xx(endNodes(1)) + tu(3 * endNodes(1) - 2) * alpha, yy(endNodes(1)) + tu(3 * endNodes(1) - 1) * alpha)
             }
             ' Lines run straight between displaced nodes, and rotations are not drawn.
-            g.DrawLine(bluePen, New PointF(GX(ptxy(0).Item1), GY(ptxy(0).Item2)), New PointF(GX(ptxy(1).Item1), GY(ptxy(1).Item2)))
+            g.DrawLine(redPen, New PointF(GX(ptxy(0).Item1), GY(ptxy(0).Item2)), New PointF(GX(ptxy(1).Item1), GY(ptxy(1).Item2)))
         Next
 
 
@@ -1157,7 +1154,7 @@ Partial Public Class Form1
         ' ******** 要素のせん断力の値を図で表示し、また値を表示する。 *
         Dim shearPen As New Pen(Color.Purple, 2)
         Dim maxShear As Double = 0
-        Dim maxElemNodeId As Integer = 0
+        Dim maxElemNo As Integer = 0
 
         Dim scl As Double
 
@@ -1165,7 +1162,7 @@ Partial Public Class Form1
             Dim Q1 As Double = Math.Abs(shearforce(elementNo, 1))
             If Q1 > maxShear Then
                 maxShear = Q1
-                maxElemNodeId = elementNo
+                maxElemNo = elementNo
             End If
         Next
         If maxShear = 0 Then maxShear = 1
@@ -1210,9 +1207,9 @@ Partial Public Class Form1
         Next
 
         ' Display the maximum shear force label
-        If maxElemNodeId > 0 Then
-            Dim mid_x As Single = (GX(xx(ii(maxElemNodeId))) + GX(xx(jj(maxElemNodeId)))) / 2
-            Dim mid_y As Single = (GY(yy(ii(maxElemNodeId))) + GY(yy(jj(maxElemNodeId)))) / 2
+        If maxElemNo > 0 Then
+            Dim mid_x As Single = (GX(xx(ii(maxElemNo))) + GX(xx(jj(maxElemNo)))) / 2
+            Dim mid_y As Single = (GY(yy(ii(maxElemNo))) + GY(yy(jj(maxElemNo)))) / 2
 
             Dim txt As String = "Q_max = " & maxShear.ToString("0.000E00")
             g.DrawString(txt, New Font("Arial", 10, FontStyle.Bold), New SolidBrush(Color.Blue), _
@@ -1282,8 +1279,8 @@ Partial Public Class Form1
             ' index 11, which is then clamped to 10.
             Dim colorIdx As Integer = CInt(NCOLORS * (axfval - minAxf) / (maxAxf - minAxf)) + 1
             colorIdx = Math.Max(1, Math.Min(NCOLORS, colorIdx))
-            Dim momentPen As New Pen(gradColors(colorIdx), 4)
-            g.DrawLine(momentPen, nodeGX(ii(i)), nodeGY(ii(i)), nodeGX(jj(i)), nodeGY(jj(i)))
+            Dim axialPen As New Pen(gradColors(colorIdx), 4)
+            g.DrawLine(axialPen, nodeGX(ii(i)), nodeGY(ii(i)), nodeGX(jj(i)), nodeGY(jj(i)))
 
             ' -------- 要素番号をオフセット配置（黒文字＋白塗り円）--------
             Dim txtstL = New PointF(GX(xx(ii(i))), GY(yy(ii(i))))
