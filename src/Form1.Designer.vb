@@ -32,11 +32,11 @@ Partial Class Form1
         表示PToolStripMenuItem = New ToolStripMenuItem()
         変形図DToolStripMenuItem = New ToolStripMenuItem()
         MomentToolStripMenuItem = New ToolStripMenuItem()
-        ToolStripMenuItem1 = New ToolStripMenuItem()
+        ShearForceToolStripMenuItem = New ToolStripMenuItem()
         軸力ToolStripMenuItem = New ToolStripMenuItem()
         コピーToolStripMenuItem = New ToolStripMenuItem()
         VersionVToolStripMenuItem = New ToolStripMenuItem()
-        VersionVToolStripMenuItem1 = New ToolStripMenuItem()
+        Version表示VToolStripMenuItem = New ToolStripMenuItem()
         PictureBox1 = New PictureBox()
         StatusStrip1.SuspendLayout()
         MenuStrip1.SuspendLayout()
@@ -110,7 +110,7 @@ Partial Class Form1
         ' 
         ' 表示PToolStripMenuItem
         ' 
-        表示PToolStripMenuItem.DropDownItems.AddRange(New ToolStripItem() {変形図DToolStripMenuItem, MomentToolStripMenuItem, ToolStripMenuItem1, 軸力ToolStripMenuItem, コピーToolStripMenuItem})
+        表示PToolStripMenuItem.DropDownItems.AddRange(New ToolStripItem() {変形図DToolStripMenuItem, MomentToolStripMenuItem, ShearForceToolStripMenuItem, 軸力ToolStripMenuItem, コピーToolStripMenuItem})
         表示PToolStripMenuItem.Font = New Font("MS UI Gothic", 11.25F, FontStyle.Regular, GraphicsUnit.Point, CByte(128))
         表示PToolStripMenuItem.Name = "表示PToolStripMenuItem"
         表示PToolStripMenuItem.Size = New Size(68, 20)
@@ -128,11 +128,11 @@ Partial Class Form1
         MomentToolStripMenuItem.Size = New Size(167, 22)
         MomentToolStripMenuItem.Text = "Moment(&M)"
         ' 
-        ' ToolStripMenuItem1
+        ' ShearForceToolStripMenuItem
         ' 
-        ToolStripMenuItem1.Name = "ToolStripMenuItem1"
-        ToolStripMenuItem1.Size = New Size(167, 22)
-        ToolStripMenuItem1.Text = "ShearForce(&S)"
+        ShearForceToolStripMenuItem.Name = "ShearForceToolStripMenuItem"
+        ShearForceToolStripMenuItem.Size = New Size(167, 22)
+        ShearForceToolStripMenuItem.Text = "ShearForce(&S)"
         ' 
         ' 軸力ToolStripMenuItem
         ' 
@@ -148,17 +148,17 @@ Partial Class Form1
         ' 
         ' VersionVToolStripMenuItem
         ' 
-        VersionVToolStripMenuItem.DropDownItems.AddRange(New ToolStripItem() {VersionVToolStripMenuItem1})
+        VersionVToolStripMenuItem.DropDownItems.AddRange(New ToolStripItem() {Version表示VToolStripMenuItem})
         VersionVToolStripMenuItem.Font = New Font("MS UI Gothic", 11.25F, FontStyle.Regular, GraphicsUnit.Point, CByte(128))
         VersionVToolStripMenuItem.Name = "VersionVToolStripMenuItem"
         VersionVToolStripMenuItem.Size = New Size(86, 20)
         VersionVToolStripMenuItem.Text = "Version(&V)"
         ' 
-        ' VersionVToolStripMenuItem1
+        ' Version表示VToolStripMenuItem
         ' 
-        VersionVToolStripMenuItem1.Name = "VersionVToolStripMenuItem1"
-        VersionVToolStripMenuItem1.Size = New Size(171, 22)
-        VersionVToolStripMenuItem1.Text = "Version表示(&V)"
+        Version表示VToolStripMenuItem.Name = "Version表示VToolStripMenuItem"
+        Version表示VToolStripMenuItem.Size = New Size(171, 22)
+        Version表示VToolStripMenuItem.Text = "Version表示(&V)"
         ' 
         ' PictureBox1
         ' 
@@ -211,6 +211,6 @@ Partial Class Form1
     Friend WithEvents MomentToolStripMenuItem As ToolStripMenuItem
     Friend WithEvents 軸力ToolStripMenuItem As ToolStripMenuItem
     Friend WithEvents コピーToolStripMenuItem As ToolStripMenuItem
-    Friend WithEvents VersionVToolStripMenuItem1 As ToolStripMenuItem
-    Friend WithEvents ToolStripMenuItem1 As ToolStripMenuItem
+    Friend WithEvents Version表示VToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents ShearForceToolStripMenuItem As ToolStripMenuItem
 End Class

@@ -1629,12 +1629,12 @@ Partial Public Class Form1
         PictureBox1.Invalidate()
     End Sub
 
-    Private Sub VersionVToolStripMenuItem1_Click(sender As Object, e As EventArgs) Handles VersionVToolStripMenuItem1.Click
+    Private Sub Version表示VToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles Version表示VToolStripMenuItem.Click
 
         MessageBox.Show("平面ラーメンのFEM解析プログラム Ver.1.05" & vbCr & "        CopyRight (C) by K. M. 2025 ")
     End Sub
 
-    Private Sub ToolStripMenuItem1_Click(sender As Object, e As EventArgs) Handles ToolStripMenuItem1.Click
+    Private Sub ShearForceToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ShearForceToolStripMenuItem.Click
         DrawMode = "DrawFrame2DShearForce"
         PictureBox1.Invalidate()
     End Sub

@@ -24,7 +24,7 @@ Public Class DisplayTests
         Using p = Picture(f)
             Assert.True(Near(p.GetPixel(x - 30, y), 255, 220, 155), p.GetPixel(x - 30, y).ToString())
         End Using
-        Click(f, f.ToolStripMenuItem1)
+        Click(f, f.ShearForceToolStripMenuItem)
         Using p = Picture(f)
             Assert.True(Near(p.GetPixel(x - 30, y), 205, 155, 205), p.GetPixel(x - 30, y).ToString())
         End Using
@@ -48,7 +48,7 @@ Public Class DisplayTests
     <Fact>
     Public Sub VersionShowsItsMessage()
         Dim f = NewForm()
-        Assert.Contains("Ver.1.05", Click(f, f.VersionVToolStripMenuItem1))
+        Assert.Contains("Ver.1.05", Click(f, f.Version表示VToolStripMenuItem))
     End Sub
 
     <Fact>
