@@ -116,11 +116,10 @@ Partial Public Class Form1
         If OpenFileDialog1.ShowDialog = DialogResult.OK Then
             fname = OpenFileDialog1.FileName
 
-            Dim istr As String = fname
             ' File number 1 is shared with output1, and each closes it before the other opens it.
             ' A load that failed part-way left it open, so it is closed here first.
             FileClose(1)
-            FileOpen(1, istr, OpenMode.Input)
+            FileOpen(1, fname, OpenMode.Input)
 
             '  ------ データ入力 --------
             Input(1, np)
@@ -138,7 +137,6 @@ Partial Public Class Form1
                 tu(n1) = 0
                 tu0(n1) = 0
                 tf(n1) = 0
-                ifix(n1) = 0
                 tf0(n1) = 0
             Next
 
@@ -716,7 +714,7 @@ Partial Public Class Form1
             Dim exists As Boolean
             exists = My.Computer.FileSystem.FileExists("c:\Program files\hidemaru\hidemaru.exe")
             Dim a As String
-            Dim wordpad As String, p1 As String, p2 As String
+            Dim wordpad As String, p1 As Integer, p2 As String
             a = Environ("windir") : p1 = InStr(a, "\") : p2 = Mid(a, 1, p1 - 1)
 
             If Environ("OS") = "Windows_NT" Then
@@ -1022,7 +1020,6 @@ Partial Public Class Form1
     ' *********************************************************************************************
     Private Sub DrawFrame2DMoment(g As Graphics)
         ' ********** 要素の モ－メントの値を図で表示し、また値を表示する。**
-        Dim momentPen As New Pen(Color.DarkGreen, 2)
         Dim maxMom As Double = 0
         Dim maxElemNodeId As Integer = 0
         For elementNo As Integer = 1 To ne
@@ -1152,7 +1149,6 @@ Partial Public Class Form1
     ' *******************************************
     Private Sub DrawFrame2DShearForce(g As Graphics)
         ' ******** 要素のせん断力の値を図で表示し、また値を表示する。 *
-        Dim shearPen As New Pen(Color.Purple, 2)
         Dim maxShear As Double = 0
         Dim maxElemNo As Integer = 0
 
